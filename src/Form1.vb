@@ -5,7 +5,7 @@ Public Class Form1
     Dim generator As Integer
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        Dim due As New SqlConnection("data source=dbserver.example;initial catalog=sample;user id=sa;password=YOUR_PASSWORD")
+        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
         due.Open()
         generator = 1
         ' Probe IDs upward from 1 until one has no row, giving the lowest unused ID. With IDs 1, 2
@@ -61,14 +61,14 @@ Public Class Form1
 
         ' The connection is closed by now; Fill opens a closed connection itself and closes it
         ' again afterwards.
-        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tbboffinfo", due)
+        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tboffinfo", due)
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
     End Sub
 
     Private Sub btnsave_Click(sender As System.Object, e As System.EventArgs) Handles btnsave.Click
-        Dim due As New SqlConnection("data source=dbserver.example;initial catalog=sample;user id=sa;password=YOUR_PASSWORD")
+        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
         due.Open()
 
 
@@ -136,7 +136,7 @@ Public Class Form1
     End Sub
 
     Private Sub btndelete_Click(sender As System.Object, e As System.EventArgs) Handles btndelete.Click
-        Dim due As New SqlConnection("data source=dbserver.example;initial catalog=sample;user id=sa;password=YOUR_PASSWORD")
+        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
         due.Open()
 
 
@@ -172,7 +172,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnedit_Click(sender As System.Object, e As System.EventArgs) Handles btnedit.Click
-        Dim due As New SqlConnection("data source=dbserver.example;initial catalog=sample;user id=sa;password=YOUR_PASSWORD")
+        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
         due.Open()
 
         ' Any row with this name blocks the edit, including the row being edited, so Last is only

@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("data source=localhost;initial catalog=sample;user id=sa;password=YOUR_PASSWORD")>  _
+        Public ReadOnly Property sampleConnectionString() As String
+            Get
+                Return CType(Me("sampleConnectionString"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
