@@ -133,6 +133,7 @@ Public Class Form1
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
+        due.Close()
     End Sub
 
     Private Sub btndelete_Click(sender As System.Object, e As System.EventArgs) Handles btndelete.Click
@@ -169,6 +170,7 @@ Public Class Form1
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
+        due.Close()
     End Sub
 
     Private Sub btnedit_Click(sender As System.Object, e As System.EventArgs) Handles btnedit.Click
@@ -201,6 +203,7 @@ Public Class Form1
         Dim dtable3 As DataTable = New DataTable
         dsql3.Fill(dtable3)
         dv1.DataSource = dtable3
+        due.Close()
     End Sub
 
     Private Sub dv1_MouseDoubleClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles dv1.MouseDoubleClick

@@ -9,6 +9,9 @@ Public Class StubServer
         File.Delete(Database)
         server = Process.Start(New ProcessStartInfo("mono", String.Join(" ", Path.Combine(root, "stubs/bin/Debug/net48/SqlServerStub.exe"), Database, Path.Combine(root, "src/schema.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         server.StandardOutput.ReadLine() ' listening
+        ' One pooled connection: a click that leaves its connection open makes the next Open time out.
+        Dim settings = GetType(Form1).Assembly.GetType("sample.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        settings("sampleConnectionString") &= ";Max Pool Size=1;Connect Timeout=2"
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -94,7 +97,9 @@ Public Class Form1Tests
         Control("txtn").Text = "Bert"
         Control("txtlast").Text = "Rye"
         Control("btnedit").PerformClick()
-        Assert.Equal("1 Ann Lee 100, 2 Bert Rye 101, 4 Cy Sun 103", Rows())
+        Control("txtn").Text = "Cal"
+        Control("btnedit").PerformClick()
+        Assert.Equal("1 Ann Lee 100, 2 Cal Rye 101, 4 Cy Sun 103", Rows())
     End Sub
 
     <Fact>
@@ -103,7 +108,10 @@ Public Class Form1Tests
         Control("btndelete").PerformClick()
         Assert.Equal("1 Ann Lee 100, 4 Cy Sun 103", Rows())
         Assert.Equal("2", Control("txtid").Text)
-        Assert.Equal(2, Control("dv1").DataSource.Rows.Count)
+        Control("txtid").Text = "4"
+        Control("btndelete").PerformClick()
+        Assert.Equal("1 Ann Lee 100", Rows())
+        Assert.Equal(1, Control("dv1").DataSource.Rows.Count)
     End Sub
 
     <Fact>
@@ -122,6 +130,7 @@ Public Class Form1Tests
         Dim before = Rows()
         Control("txtid").Text = id
         Control("txtn").Text = name
+        Assert.Equal(message, ClickForMessage(button))
         Assert.Equal(message, ClickForMessage(button))
         Assert.Equal(before, Rows())
         Assert.Equal(3, Control("dv1").DataSource.Rows.Count)
