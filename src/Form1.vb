@@ -177,10 +177,10 @@ Public Class Form1
         Dim due As New SqlConnection(My.Settings.sampleConnectionString)
         due.Open()
 
-        ' Any row with this name blocks the edit, including the row being edited, so Last is only
-        ' updated when Name changes too.
-        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name", due)
+        ' Any other row with this name blocks the edit; the row being edited may keep its name.
+        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name and ID<>@ID", due)
         dsql.SelectCommand.Parameters.AddWithValue("@Name", txtn.Text)
+        dsql.SelectCommand.Parameters.AddWithValue("@ID", txtid.Text)
         Dim dtable As DataTable = New DataTable
         dsql.Fill(dtable)
         If dtable.Rows.Count > 0 Then

@@ -97,9 +97,9 @@ Public Class Form1Tests
         Control("txtn").Text = "Bert"
         Control("txtlast").Text = "Rye"
         Control("btnedit").PerformClick()
-        Control("txtn").Text = "Cal"
-        Control("btnedit").PerformClick()
-        Assert.Equal("1 Ann Lee 100, 2 Cal Rye 101, 4 Cy Sun 103", Rows())
+        Control("txtlast").Text = "Ray"
+        Assert.Null(ClickForMessage("btnedit")) ' the row keeps its own name
+        Assert.Equal("1 Ann Lee 100, 2 Bert Ray 101, 4 Cy Sun 103", Rows())
     End Sub
 
     <Fact>
