@@ -98,7 +98,7 @@ Public Class Form1
                 dsql1.Parameters.Add(New SqlParameter("@Room", SqlDbType.NChar)).Value = txtroom.Text
                 dsql1.ExecuteNonQuery()
 
-                ' Recompute the free ID after the insert so the form is ready for the next entry.
+                ' Recompute the free ID and room after the insert so the form is ready for the next entry.
                 generator = 1
                 While generator > 0
                     Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", due)
@@ -116,7 +116,21 @@ Public Class Form1
 
                 End While
 
-                command = New SqlCommand("select * from tblname", due)
+                generator = 100
+                While generator > 0
+                    Dim dsql5 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Room=@Room", due)
+                    dsql5.SelectCommand.Parameters.AddWithValue("@Room", CStr(generator))
+                    Dim dtable5 As DataTable = New DataTable
+                    dsql5.Fill(dtable5)
+                    If dtable5.Rows.Count > 0 Then
+                        generator = generator + 1
+                    Else
+                        txtroom.Text = generator
+                        generator = 0
+                    End If
+                End While
+
+                command = New SqlCommand("select * from tboffinfo", due)
                 reader = command.ExecuteReader()
                 ComboBox1.Items.Clear()
                 While reader.Read

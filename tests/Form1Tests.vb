@@ -86,8 +86,8 @@ Public Class Form1Tests
         Control("txtlast").Text = "Fox"
         Control("btnsave").PerformClick()
         Assert.Equal("1 Ann Lee 100, 2 Bob Ray 101, 3 Dee Fox 102, 4 Cy Sun 103", Rows())
-        Assert.Equal("5", Control("txtid").Text)
-        Assert.Equal({"100", "101", "103", "102"}, CType(Control("ComboBox1"), ComboBox).Items.Cast(Of Object)())
+        Assert.Equal({"5", "104"}, {Control("txtid").Text, Control("txtroom").Text})
+        Assert.Equal({"Office A", "Office B"}, CType(Control("ComboBox1"), ComboBox).Items.Cast(Of Object)())
         Assert.Equal(4, Control("dv1").DataSource.Rows.Count)
     End Sub
 
