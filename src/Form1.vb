@@ -5,13 +5,13 @@ Public Class Form1
     Dim generator As Integer
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
-        due.Open()
+        Dim connection As New SqlConnection(My.Settings.sampleConnectionString)
+        connection.Open()
         generator = 1
         ' Probe IDs upward from 1 until one has no row, giving the lowest unused ID. With IDs 1, 2
         ' and 4 stored, the result is 3. Setting generator to 0 ends the loop.
         While generator > 0
-                Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", due)
+                Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", connection)
                 Dim dtable As DataTable = New DataTable
                 dsql.Fill(dtable)
 
@@ -32,7 +32,7 @@ Public Class Form1
         ' 102. A gap is reused before any higher value.
         generator = 100
         While generator > 0
-            Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Room='" & generator & "'", due)
+            Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Room='" & generator & "'", connection)
             Dim dtable As DataTable = New DataTable
             dsql.Fill(dtable)
 
@@ -48,31 +48,31 @@ Public Class Form1
         End While
 
 
-        command = New SqlCommand("select * from tboffinfo", due)
+        command = New SqlCommand("select * from tboffinfo", connection)
         reader = command.ExecuteReader()
         ComboBox1.Items.Clear()
         While reader.Read
             ' Column 3 must hold non-null text; GetString throws on DBNull.
             ComboBox1.Items.Add(reader.GetString(3))
         End While
-        due.Close()
+        connection.Close()
 
 
 
         ' The connection is closed by now; Fill opens a closed connection itself and closes it
         ' again afterwards.
-        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tboffinfo", due)
+        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tboffinfo", connection)
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
     End Sub
 
     Private Sub btnsave_Click(sender As System.Object, e As System.EventArgs) Handles btnsave.Click
-        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
-        due.Open()
+        Dim connection As New SqlConnection(My.Settings.sampleConnectionString)
+        connection.Open()
 
 
-        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID=@ID", due)
+        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID=@ID", connection)
         dsql.SelectCommand.Parameters.AddWithValue("@ID", txtid.Text)
         Dim dtable As DataTable = New DataTable
         dsql.Fill(dtable)
@@ -82,7 +82,7 @@ Public Class Form1
 
         Else
 
-            Dim dsql4 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name", due)
+            Dim dsql4 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name", connection)
             dsql4.SelectCommand.Parameters.AddWithValue("@Name", txtn.Text)
             Dim dtable4 As DataTable = New DataTable
             dsql4.Fill(dtable4)
@@ -91,7 +91,7 @@ Public Class Form1
 
             Else
 
-                Dim dsql1 As SqlCommand = New SqlCommand("insert into tblname(ID,Name,Last,Room)values(@ID,@Name,@Last,@Room)", due)
+                Dim dsql1 As SqlCommand = New SqlCommand("insert into tblname(ID,Name,Last,Room)values(@ID,@Name,@Last,@Room)", connection)
                 dsql1.Parameters.Add(New SqlParameter("@ID", SqlDbType.NChar)).Value = txtid.Text
                 dsql1.Parameters.Add(New SqlParameter("@Name", SqlDbType.Text)).Value = txtn.Text
                 dsql1.Parameters.Add(New SqlParameter("@Last", SqlDbType.Text)).Value = txtlast.Text
@@ -101,7 +101,7 @@ Public Class Form1
                 ' Recompute the free ID and room after the insert so the form is ready for the next entry.
                 generator = 1
                 While generator > 0
-                    Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", due)
+                    Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", connection)
                     Dim dtable3 As DataTable = New DataTable
                     dsql3.Fill(dtable3)
 
@@ -118,7 +118,7 @@ Public Class Form1
 
                 generator = 100
                 While generator > 0
-                    Dim dsql5 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Room=@Room", due)
+                    Dim dsql5 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Room=@Room", connection)
                     dsql5.SelectCommand.Parameters.AddWithValue("@Room", CStr(generator))
                     Dim dtable5 As DataTable = New DataTable
                     dsql5.Fill(dtable5)
@@ -130,34 +130,34 @@ Public Class Form1
                     End If
                 End While
 
-                command = New SqlCommand("select * from tboffinfo", due)
+                command = New SqlCommand("select * from tboffinfo", connection)
                 reader = command.ExecuteReader()
                 ComboBox1.Items.Clear()
                 While reader.Read
                     ComboBox1.Items.Add(reader.GetString(3))
                 End While
-                due.Close()
+                connection.Close()
             End If
          
 
         End If
 
         ' The grid is reloaded on every path, including a rejected save.
-        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", due)
+        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", connection)
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
-        due.Close()
+        connection.Close()
     End Sub
 
     Private Sub btndelete_Click(sender As System.Object, e As System.EventArgs) Handles btndelete.Click
-        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
-        due.Open()
+        Dim connection As New SqlConnection(My.Settings.sampleConnectionString)
+        connection.Open()
 
 
         ' Fill runs whatever text the select command holds, so this deletes the row with that ID
         ' and returns no rows into dtable.
-        Dim dsql As SqlDataAdapter = New SqlDataAdapter("delete from tblname where ID=@ID", due)
+        Dim dsql As SqlDataAdapter = New SqlDataAdapter("delete from tblname where ID=@ID", connection)
         dsql.SelectCommand.Parameters.AddWithValue("@ID", txtid.Text)
         Dim dtable As DataTable = New DataTable
         dsql.Fill(dtable)
@@ -165,7 +165,7 @@ Public Class Form1
         ' A deleted ID becomes free again, and it is picked here if it is the lowest gap.
         generator = 1
         While generator > 0
-            Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", due)
+            Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname where ID='" & generator & "'", connection)
             Dim dtable3 As DataTable = New DataTable
             dsql3.Fill(dtable3)
 
@@ -180,19 +180,19 @@ Public Class Form1
 
         End While
 
-        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", due)
+        Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", connection)
         Dim dtable2 As DataTable = New DataTable
         dsql2.Fill(dtable2)
         dv1.DataSource = dtable2
-        due.Close()
+        connection.Close()
     End Sub
 
     Private Sub btnedit_Click(sender As System.Object, e As System.EventArgs) Handles btnedit.Click
-        Dim due As New SqlConnection(My.Settings.sampleConnectionString)
-        due.Open()
+        Dim connection As New SqlConnection(My.Settings.sampleConnectionString)
+        connection.Open()
 
         ' Any other row with this name blocks the edit; the row being edited may keep its name.
-        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name and ID<>@ID", due)
+        Dim dsql As SqlDataAdapter = New SqlDataAdapter("select * from tblname where Name=@Name and ID<>@ID", connection)
         dsql.SelectCommand.Parameters.AddWithValue("@Name", txtn.Text)
         dsql.SelectCommand.Parameters.AddWithValue("@ID", txtid.Text)
         Dim dtable As DataTable = New DataTable
@@ -202,7 +202,7 @@ Public Class Form1
         Else
 
             ' Room is never changed by an edit.
-            Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("update tblname set Name=@Name,Last=@Last where ID=@ID", due)
+            Dim dsql2 As SqlDataAdapter = New SqlDataAdapter("update tblname set Name=@Name,Last=@Last where ID=@ID", connection)
             dsql2.SelectCommand.Parameters.AddWithValue("@Name", txtn.Text)
             dsql2.SelectCommand.Parameters.AddWithValue("@Last", txtlast.Text)
             dsql2.SelectCommand.Parameters.AddWithValue("@ID", txtid.Text)
@@ -213,11 +213,11 @@ Public Class Form1
         End If
 
 
-        Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", due)
+        Dim dsql3 As SqlDataAdapter = New SqlDataAdapter("select * from tblname", connection)
         Dim dtable3 As DataTable = New DataTable
         dsql3.Fill(dtable3)
         dv1.DataSource = dtable3
-        due.Close()
+        connection.Close()
     End Sub
 
     Private Sub dv1_MouseDoubleClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles dv1.MouseDoubleClick
